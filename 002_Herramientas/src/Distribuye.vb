@@ -34,12 +34,12 @@ Public Class Distribuye
     End Function
 
     Private Sub GeneraArchivo(ByVal strFile As String, ByVal strCommand As String, ByVal strDestino As String)
-        Dim arch As New System.IO.StreamWriter(strFile)
+        Dim arch As New System.IO.StreamWriter(strFile & ".Tmp")
         arch.WriteLine(strCommand)
         arch.Close()
         ' The file is written relative to the current directory; Move throws if strDestino already
         ' exists.
-        System.IO.File.Move(System.IO.Directory.GetCurrentDirectory() & "\" & strFile, strDestino)
+        System.IO.File.Move(System.IO.Directory.GetCurrentDirectory() & "\" & strFile & ".Tmp", strDestino)
     End Sub
 
 End Class

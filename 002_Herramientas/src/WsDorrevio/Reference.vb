@@ -423,4 +423,24 @@ Namespace WsDorrevio
             End Get
         End Property
     End Class
+    
+    '''<remarks/>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "2.0.50727.5420")>  _
+    Public Delegate Sub LeerPedidoCompletedEventHandler(ByVal sender As Object, ByVal e As LeerPedidoCompletedEventArgs)
+    
+    '''<remarks/>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "2.0.50727.5420")>  _
+    Public Delegate Sub LeerCabTraspasosCompletedEventHandler(ByVal sender As Object, ByVal e As LeerCabTraspasosCompletedEventArgs)
+    
+    '''<remarks/>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "2.0.50727.5420")>  _
+    Public Delegate Sub LeeDetTraspasosCompletedEventHandler(ByVal sender As Object, ByVal e As LeeDetTraspasosCompletedEventArgs)
+    
+    '''<remarks/>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "2.0.50727.5420")>  _
+    Public Delegate Sub ProcesaVentasCompletedEventHandler(ByVal sender As Object, ByVal e As ProcesaVentasCompletedEventArgs)
+    
+    '''<remarks/>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "2.0.50727.5420")>  _
+    Public Delegate Sub ControlCierreCompletedEventHandler(ByVal sender As Object, ByVal e As ControlCierreCompletedEventArgs)
 End Namespace
