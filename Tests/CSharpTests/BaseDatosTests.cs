@@ -3,29 +3,12 @@ using System.Data.SqlClient;
 using System.IO;
 using System.Windows.Forms;
 using Xunit;
+using static CSharpTests.Ayuda;
 
 namespace CSharpTests
 {
     public class BaseDatosTests
     {
-        public const string Cadena = "Data Source=127.0.0.1,1433;Initial Catalog=Risc;User ID=sa;Password=Risc;MultipleActiveResultSets=True";
-
-        public static object Consulta(string sql)
-        {
-            using (SqlConnection con = new SqlConnection(Cadena))
-            {
-                con.Open();
-                return new SqlCommand(sql, con).ExecuteScalar();
-            }
-        }
-
-        public static string Carpeta()
-        {
-            string dir = Path.Combine(Path.GetTempPath(), "CSharpTests_" + Guid.NewGuid().ToString("N"));
-            Directory.CreateDirectory(dir);
-            return dir;
-        }
-
         [Fact]
         public void MEjecutaArchivoSQL_TodoONada()
         {
