@@ -10,3 +10,4 @@ start() {  # port, log name, command...
     echo "stand-in on port $port did not start: see $here/data/$log.log" >&2; return 1
 }
 start 1433 sqlserver /usr/bin/python3 "$here/sqlserver.py"
+start 2121 ftpserver /usr/bin/python3 "$here/ftpserver.py"

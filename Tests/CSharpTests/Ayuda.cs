@@ -32,6 +32,9 @@ namespace CSharpTests
             return Guid.NewGuid().ToString("N").Substring(0, 12);
         }
 
+        // The FTP server's folder on disk (stubs/ftpserver.py).
+        public static readonly string RaizFTP = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../stubs/data/ftp"));
+
         // Waits until the condition holds, failing once the deadline has passed.
         public static void Espera(Func<bool> condicion, int segundos = 30)
         {
@@ -60,6 +63,9 @@ namespace CSharpTests
                 RutaActualizacionesOficinas = Path.Combine(dir, "OficinasActualizaciones"),
                 RutaActualizacionesASucursaldesdeOficinas = Path.Combine(dir, "OficinasTienda"),
                 RutaEjecucionDT = dir,
+                PtoIpServidorFtp = "127.0.0.1:2121",
+                UsuarioFTP = "sucursal",
+                PasswordFTP = "sucursal",
             };
         }
     }
