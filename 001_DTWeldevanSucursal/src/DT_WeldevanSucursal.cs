@@ -525,6 +525,7 @@ namespace DT_WeldevanSucursal
 
         private void tarea4FTP(object sender, System.Timers.ElapsedEventArgs e)
         {
+            TimerTarea4FTP.Stop();
 
             try
             {
@@ -538,6 +539,7 @@ namespace DT_WeldevanSucursal
             {
             }
 
+            TimerTarea4FTP.Start();
         }
 
         //Crea El Timer y Lo Inicia 4
@@ -551,6 +553,7 @@ namespace DT_WeldevanSucursal
 
         private void tarea5FTP(object sender, System.Timers.ElapsedEventArgs e)
         {
+            TimerTarea5FTP.Stop();
 
             try
             {
@@ -564,6 +567,7 @@ namespace DT_WeldevanSucursal
             {
             }
 
+            TimerTarea5FTP.Start();
         }
 
         //Crea El Timer y Lo Inicia 4
