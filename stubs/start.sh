@@ -11,3 +11,4 @@ start() {  # port, log name, command...
 }
 start 1433 sqlserver /usr/bin/python3 "$here/sqlserver.py"
 start 2121 ftpserver /usr/bin/python3 "$here/ftpserver.py"
+start 8080 webservices /usr/bin/python3 "$here/webservices.py"
