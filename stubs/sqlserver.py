@@ -86,7 +86,7 @@ class Reader:
         name = self.text(self.unpack('<B')[0])
         self.take(1)                                  # status flags
         kind = self.unpack('<B')[0]
-        if kind in (0x26, 0x68, 0x6D, 0x6F):           # INTN, BITN, FLTN, DATETIMN
+        if kind in (0x26, 0x68, 0x6D):                 # INTN, BITN, FLTN
             self.take(1)
             size = self.unpack('<B')[0]
             raw = self.take(size)
@@ -94,8 +94,6 @@ class Reader:
                 return name, None
             if kind == 0x6D:
                 return name, struct.unpack('<d' if size == 8 else '<f', raw)[0]
-            if kind == 0x6F:
-                raise ValueError('datetime parameters are not supported')
             return name, int.from_bytes(raw, 'little', signed=True)
         if kind in (0xE7, 0xA7, 0xEF, 0xAF):           # NVARCHAR, VARCHAR, NCHAR, CHAR
             maxlen = self.unpack('<H')[0]

@@ -1,5 +1,6 @@
 #!/usr/bin/env bash
 # Starts every stand-in that is not already listening, and waits until each answers.
+set -e
 here=$(cd "$(dirname "$0")" && pwd)
 mkdir -p "$here/data"
 start() {  # port, log name, command...

@@ -32,8 +32,9 @@ namespace CSharpTests
             return Guid.NewGuid().ToString("N").Substring(0, 12);
         }
 
-        // The FTP server's folder on disk (stubs/ftpserver.py).
+        // The stand-ins' folders on disk: the FTP server's (stubs/ftpserver.py) and the web services' store.
         public static readonly string RaizFTP = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../stubs/data/ftp"));
+        public static readonly string AlmacenWS = Path.GetFullPath(Path.Combine(RaizFTP, "../ws"));
 
         // Waits until the condition holds, failing once the deadline has passed.
         public static void Espera(Func<bool> condicion, int segundos = 30)

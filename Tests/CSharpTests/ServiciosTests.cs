@@ -44,11 +44,11 @@ namespace CSharpTests
         [Fact]
         public void MMoverArchivo_ArchivaYPideConvertirMientrasHayEnlace()
         {
-            string destino = Path.Combine(dir, "Documentos"), almacen = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../stubs/data/ws");
+            string destino = Path.Combine(dir, "Documentos");
             string[] archivos = { Path.Combine(dir, "A" + Unico() + ".txt"), Path.Combine(dir, "B" + Unico() + ".txt"), Path.Combine(dir, "C" + Unico() + ".txt") };
             foreach (string archivo in archivos)
                 File.WriteAllText(archivo, "documento");
-            string recibido = Path.Combine(almacen, "Recibidos", "CSharpTests_" + Unico() + ".txt");
+            string recibido = Path.Combine(AlmacenWS, "Recibidos", "CSharpTests_" + Unico() + ".txt");
             Directory.CreateDirectory(Path.GetDirectoryName(recibido));
             File.WriteAllText(recibido, "recibido");
 
@@ -58,7 +58,7 @@ namespace CSharpTests
 
             File.WriteAllText(Path.Combine(destino, "Prueba.con"), "");
             dt.MMoverArchivo(archivos[1], destino);
-            Assert.True(File.Exists(Path.Combine(almacen, "Convertidos", Path.GetFileName(recibido))));
+            Assert.True(File.Exists(Path.Combine(AlmacenWS, "Convertidos", Path.GetFileName(recibido))));
 
             File.Copy(archivos[2], Path.Combine(destino, Path.GetFileName(archivos[2])));
             dt.MMoverArchivo(archivos[2], destino);
