@@ -36,9 +36,12 @@ def local(tag):
 def dataset_rows(element):
     """[(table, {column: text})] of a DataSet: a diffgram's, or plain DataSet XML's."""
     diffgram = element.find('{%s}diffgram' % DIFFGRAM)
-    root = diffgram[0] if diffgram is not None and len(diffgram) else (element if diffgram is None else None)
-    if root is None:
-        return []
+    if diffgram is None:
+        root = element                                     # plain DataSet XML
+    elif len(diffgram):
+        root = diffgram[0]
+    else:
+        return []                                          # an empty DataSet
     return [(local(row.tag), {local(c.tag): c.text or '' for c in row}) for row in root
             if not local(row.tag).startswith('schema')]
 
