@@ -510,8 +510,11 @@ namespace DT_WeldevanSucursal
 
         private void tarea2FTP(object sender, System.Timers.ElapsedEventArgs e)
         {
+            TimerTarea2FTP.Stop();
 
             FTPMCopiarYMoverSucursal(this.RutaOrigen, this.RutaDestino, this.RutaDestinoOficinas);
+
+            TimerTarea2FTP.Start();
         }
 
         //Crea El Timer y Lo Inicia 5
@@ -581,6 +584,7 @@ namespace DT_WeldevanSucursal
 
         private void tarea6FTP(object sender, System.Timers.ElapsedEventArgs e)
         {
+            TimerTarea6FTP.Stop();
 
             FTPMCopiarYMoverSucursal(this.RutaOrigen, this.RutaDestino, this.RutaDestinoOficinas);
 
@@ -2657,8 +2661,6 @@ namespace DT_WeldevanSucursal
 
         public void FTPMCopiarYMoverSucursal(string _DirectorioOrigen, string _SubDirectorioDestinoLocal, string _DirectorioDestinoServidor)
         {
-
-            TimerTarea6FTP.Stop();
 
             if (System.IO.Directory.Exists(_DirectorioOrigen))
             {

@@ -42,11 +42,16 @@ namespace CSharpTests
             Assert.Equal("select 2", File.ReadAllText(Path.Combine(dt.RutaDestinoActualizaciones, todas.ToUpper())));
         }
 
+        // 2FTP sends and files the branch's file without 6FTP, beside 4FTP and 5FTP.
         [Fact]
-        public void Tareas4FTPy5FTP_AplicanYRegistranUnaVez_YNoElQueFalla()
+        public void Tareas2FTP4FTPy5FTP_EnviaYArchiva_AplicanYRegistranUnaVez_YNoElQueFalla()
         {
             DT_WeldevanSucursal.DT_WeldevanSucursal dt = ServicioFTP();
             string clave = Unico(), todas = "T010000" + clave + ".Risc", malo = "T010000" + Unico() + ".Risc", tienda = "T010025" + clave + ".Risc";
+            string nombre = "T010025" + Unico() + ".Risc";
+            Directory.CreateDirectory(dt.RutaOrigen);
+            File.WriteAllText(Path.Combine(dt.RutaOrigen, nombre), "select 1");
+            dt.IniciaTarea2FTP();
             File.WriteAllText(Path.Combine(RaizFTP, remota, "Actualizaciones", todas), "insert into R_Caja (C_Usuario, C_Total) values ('" + clave + "', 1)");
             File.WriteAllText(Path.Combine(RaizFTP, remota, "Actualizaciones", malo), "insert into R_NoExiste values (1)");
             File.WriteAllText(Path.Combine(RaizFTP, remota, "Tienda", tienda), "update R_Caja set C_Total = C_Total + 10 where C_Usuario = '" + clave + "'");
@@ -60,6 +65,9 @@ namespace CSharpTests
             Assert.Equal(11.0, Consulta("select C_Total from R_Caja where C_Usuario = '" + clave + "'"));
             Assert.Equal(1, Registros(todas));
             Assert.Equal(0, Registros(malo));
+            Espera(() => File.Exists(Path.Combine(dt.RutaDestino, nombre.Substring(7, 6), nombre)));
+            Assert.Equal("select 1", File.ReadAllText(Path.Combine(RaizFTP, remota, "Oficinas", "Entrada", nombre)));
+            Assert.Single(Directory.GetFiles(Path.Combine(RaizFTP, remota, "Oficinas", "Entrada")));
         }
     }
 }
