@@ -14,6 +14,7 @@ Public Class Conexiones
         Dim strCad As String
         ' Only the first line of the file is decoded.
         strCad = objCif.DeCodifica(file.ReadLine)
+        file.Close()
         Return strCad
     End Function
 

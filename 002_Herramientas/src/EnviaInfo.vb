@@ -92,8 +92,9 @@ Public Class EnviaInfo
                     i = i + 1
                 End Try
                 Try
-                    ' If this call throws, mensaje keeps the previous sale's reply.
-                    mensaje = WS.ProcesaVentas(dsDatos)
+                    ' The sale is sent only when all four reads succeed. If this call throws, or a
+                    ' read failed, mensaje keeps the previous sale's reply.
+                    If i = 0 Then mensaje = WS.ProcesaVentas(dsDatos)
                 Catch ex5 As Exception
                     i = i + 1
                 End Try
@@ -108,6 +109,8 @@ Public Class EnviaInfo
                     Catch ex As Exception
                         mensaje = "Error al Borrar Folio"
                         ' A failed delete returns at once, and the remaining folios stay queued.
+                        dp.Close()
+                        conSQL.Close()
                         EnviaVentas = mensaje
                         Exit Function
                     End Try

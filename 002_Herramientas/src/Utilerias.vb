@@ -34,9 +34,10 @@ Public Class Utilerias
             End If
             dblSumaP += intMatriz
         Next
-        ' Example "4528": 16→7, 2, 10→1 and 4 sum to 14, and (1+1)*10 − 14 = 6.
-        Dim dblCalc As Integer = (Convert.ToInt16(dblSumaP.ToString.Trim.Substring(0, 1)) + 1) * 10
-        dblCifraR = dblCalc - dblSumaP
+        ' Example "4528": 16→7, 2, 10→1 and 4 sum to 14, and (1+1)*10 − 14 = 6; a sum that is a
+        ' multiple of 10 gives 0.
+        Dim dblCalc As Integer = (dblSumaP \ 10 + 1) * 10
+        dblCifraR = (dblCalc - dblSumaP) Mod 10
         Return dblCifraR
 
     End Function

@@ -41,8 +41,8 @@ Public Class EstructurasTests
         Revisa(dd.CreaInsert(), "R_DetDevoluciones", "DD_ClaveProd", "DD_Cargo", "0", "DD_Transaccion", "9")
         Dim caja As New E.MovimientoCaja : caja.Inicializa() : caja.strObservaciones = Marca : caja.strClaveMov = "RET" : caja.dblTotal = 50
         Revisa(caja.CreaInsert(), "R_Caja", "C_Observaciones", "C_ClaveMov", "RET", "C_Total", "50", "C_Signo", "+")
-        Dim cc As New E.CtrlCierre : cc.Inicializa() : cc.strUsuario = Marca : cc.dtFecha = fecha : cc.strHora = "09:15:00" : cc.dblImporte = 100 : cc.dblOtraTR = 3
-        Revisa(cc.CreaInsert(), "R_ControlCierre", "CC_Usuario", "CC_Fecha", "2024-03-05 09:15:00", "CC_Importe", "100", "CC_OtraCap", "3")
+        Dim cc As New E.CtrlCierre : cc.dblTarjetasC = 9 : cc.Inicializa() : cc.strUsuario = Marca : cc.dtFecha = fecha : cc.strHora = "09:15:00" : cc.dblImporte = 100 : cc.dblOtraTR = 3
+        Revisa(cc.CreaInsert(), "R_ControlCierre", "CC_Usuario", "CC_Fecha", "2024-03-05 09:15:00", "CC_Importe", "100", "CC_OtraCap", "3", "CC_TarjetaC", "0")
         Dim cot As New E.Cotizacón : cot.Inicializa() : cot.strDescri = Marca : cot.dtFecha = fecha : cot.strHora = "09:15:00" : cot.dblCostoF = 8
         Revisa(cot.GetInsert(Nothing), "R_Cotizaciones", "C_Descri", "C_Fecha", "2024-03-05 09:15:00", "C_CostoF", "8")
         Dim pc As New E.PedidosCab : pc.inicializa() : pc.strFolio = Marca : pc.strTipoPedido = "N" : pc.dlbTransaccion = 12

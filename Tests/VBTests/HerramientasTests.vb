@@ -28,13 +28,13 @@ Public Class HerramientasTests
     End Sub
 
     <Fact>
-    Public Sub DistribuyeMovimiento_UnArchivoPorLinea()
+    Public Sub DistribuyeMovimiento_UnArchivoPorMarca()
         Dim raiz As String = Carpeta()
         Dim trabajo As String = Path.Combine(raiz, "Trabajo")
         Directory.CreateDirectory(trabajo)
         Directory.CreateDirectory(Path.Combine(raiz, "BandejaDeSalida", "123"))
         Dim nombre As String = "MOVS010ABCDEFG123.Risc"
-        Dim lineas As String() = {"insert into R_CabTraspasos values (1)", "insert into R_DetTraspasos values (2)", "insert into R_TarjetasPropias values (3)"}
+        Dim lineas As String() = {"insert into R_CabTraspasos values (1)", "insert into R_DetTraspasos values (2)", "insert into R_TarjetasPropias values (3)", "insert into R_DetTraspasos values (4)"}
         File.WriteAllLines(Path.Combine(trabajo, nombre), lineas)
         Dim anterior As String = Directory.GetCurrentDirectory()
         Directory.SetCurrentDirectory(trabajo)
@@ -45,7 +45,7 @@ Public Class HerramientasTests
         End Try
         Dim bandeja As String = Path.Combine(raiz, "BandejaDeSalida")
         Assert.Equal({lineas(0)}, File.ReadAllLines(Path.Combine(bandeja, "123", "CT010" & nombre)))
-        Assert.Equal({lineas(1)}, File.ReadAllLines(Path.Combine(bandeja, "123", "DT010" & nombre)))
+        Assert.Equal({lineas(1), lineas(3)}, File.ReadAllLines(Path.Combine(bandeja, "123", "DT010" & nombre)))
         Assert.Equal({lineas(2)}, File.ReadAllLines(Path.Combine(bandeja, "GS010" & nombre)))
         Assert.Equal(lineas, File.ReadAllLines(Path.Combine(trabajo, nombre)))
     End Sub
@@ -59,6 +59,9 @@ Public Class HerramientasTests
     Public Sub CalculaDigitoV_DigitoDeControl_YNoDigitoFalla()
         Dim util As New Herramientas.Utilerias
         Assert.Equal(6, util.CalculaDigitoV("4528"))
+        Assert.Equal(2, util.CalculaDigitoV("4"))
+        Assert.Equal(0, util.CalculaDigitoV("19"))
+        Assert.Equal(2, util.CalculaDigitoV("999999999999"))
         Assert.Throws(Of FormatException)(Function() util.CalculaDigitoV("45a8"))
     End Sub
 

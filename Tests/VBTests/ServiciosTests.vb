@@ -84,6 +84,18 @@ Public Class ServiciosTests
         Assert.Equal("Recibido folio " & folio & ": R_CabVenta 1, R_DetVenta 2, R_Pagos 1, R_Movimientos 1", envia.EnviaVentas(clave, New SqlClient.SqlConnection(Cadena)))
         Assert.Equal(0, Ejecuta("select count(*) from r_folioventa where fv_folio = " & folio))
         Assert.Equal("-1", envia.EnviaVentas(clave, New SqlClient.SqlConnection("Data Source=127.0.0.1,1;Connect Timeout=2")))
+        ' A folio whose delete fails ends the run with the connection closed (the trigger is in
+        ' SQLite's words, as the stand-in runs the SQL on SQLite).
+        Ejecuta("insert into r_folioventa (fv_folio, fv_transaccion, fv_tipotrans) values (" & folio & ", " & (folio + 1) & ", 'V')")
+        Ejecuta("create trigger VBTests_" & clave & " before delete on r_folioventa when old.fv_folio = " & folio & " begin select raise(abort, 'no'); end")
+        Dim conexion As New SqlClient.SqlConnection(Cadena)
+        Try
+            Assert.Equal("Error al Borrar Folio", envia.EnviaVentas(clave, conexion))
+            Assert.Equal(ConnectionState.Closed, conexion.State)
+        Finally
+            Ejecuta("drop trigger VBTests_" & clave)
+            Ejecuta("delete r_folioventa where fv_folio = " & folio)
+        End Try
     End Sub
 
     <Fact>
