@@ -152,10 +152,11 @@ namespace DT_WeldevanSucursal
                 {
 
                     SqlTransaction sqlTran = _ConexionSQL.BeginTransaction();
+                    System.IO.StreamReader myFile = null;
 
                     try
                     {
-                        System.IO.StreamReader myFile = new System.IO.StreamReader(NombreFichero);
+                        myFile = new System.IO.StreamReader(NombreFichero);
                         string TextLine = "";
                         SqlCommand myCommand = new SqlCommand("", _ConexionSQL);
 
@@ -180,6 +181,7 @@ namespace DT_WeldevanSucursal
                     }
                     catch (Exception)
                     {
+                        if (myFile != null) { myFile.Close(); }
                         sqlTran.Rollback();
                         EstatusEjecucion = "0";
                     }
@@ -260,7 +262,7 @@ namespace DT_WeldevanSucursal
                 {
                     if (!System.IO.File.Exists(_ArchivoTempConexion))
                     {
-                        System.IO.File.Create(_ArchivoTempConexion);
+                        System.IO.File.Create(_ArchivoTempConexion).Close();
                     }
                 }
                 else
@@ -426,46 +428,47 @@ namespace DT_WeldevanSucursal
 
                 System.Data.DataView dv = new System.Data.DataView(_DtDatos3, "Archivo <> '*' ", "Archivo", System.Data.DataViewRowState.CurrentRows);
 
-                SqlConnection _ConexionSQL3 = MConectarSQL();
-
-                foreach (System.Data.DataRowView selectedrow in dv)
+                using (SqlConnection _ConexionSQL3 = MConectarSQL())
                 {
-
-                    string ArchivoOrigen = selectedrow["Archivo"].ToString().Trim();
-                    string SubDirectorioDestinoLocal = System.IO.Path.Combine(_SubDirectorioDestinoLocal, ArchivoOrigen.Substring(7, 6));//7 posicion donde empieza el numero de sucursal, 6 el total de digitos del numero de sucursal
-                    if (!System.IO.Directory.Exists(SubDirectorioDestinoLocal))
+                    foreach (System.Data.DataRowView selectedrow in dv)
                     {
-                        System.IO.Directory.CreateDirectory(SubDirectorioDestinoLocal);
-                    }
 
-                    string ArchivoOrigenPath = System.IO.Path.Combine(_DirectorioOrigen, ArchivoOrigen);
-                    string ArchivoDestinoLocalPath = System.IO.Path.Combine(SubDirectorioDestinoLocal, ArchivoOrigen);
-
-                    if (!System.IO.File.Exists(ArchivoDestinoLocalPath))
-                    {
-                        try
+                        string ArchivoOrigen = selectedrow["Archivo"].ToString().Trim();
+                        string SubDirectorioDestinoLocal = System.IO.Path.Combine(_SubDirectorioDestinoLocal, ArchivoOrigen.Substring(7, 6));//7 posicion donde empieza el numero de sucursal, 6 el total de digitos del numero de sucursal
+                        if (!System.IO.Directory.Exists(SubDirectorioDestinoLocal))
                         {
-                            
-                            if(MEjecutaArchivoSQL(ArchivoOrigenPath, _ConexionSQL3) == "1")
+                            System.IO.Directory.CreateDirectory(SubDirectorioDestinoLocal);
+                        }
+
+                        string ArchivoOrigenPath = System.IO.Path.Combine(_DirectorioOrigen, ArchivoOrigen);
+                        string ArchivoDestinoLocalPath = System.IO.Path.Combine(SubDirectorioDestinoLocal, ArchivoOrigen);
+
+                        if (!System.IO.File.Exists(ArchivoDestinoLocalPath))
+                        {
+                            try
                             {
-                                System.IO.File.Move(ArchivoOrigenPath, ArchivoDestinoLocalPath);
+                            
+                                if(MEjecutaArchivoSQL(ArchivoOrigenPath, _ConexionSQL3) == "1")
+                                {
+                                    System.IO.File.Move(ArchivoOrigenPath, ArchivoDestinoLocalPath);
+                                }
+                            }
+                            catch
+                            {
                             }
                         }
-                        catch
+                        else
                         {
+                            try
+                            {
+                                System.IO.File.Delete(ArchivoOrigenPath);
+                            }
+                            catch
+                            {
+                            }
                         }
-                    }
-                    else
-                    {
-                        try
-                        {
-                            System.IO.File.Delete(ArchivoOrigenPath);
-                        }
-                        catch
-                        {
-                        }
-                    }
 
+                    }
                 }
 
             }
@@ -494,9 +497,14 @@ namespace DT_WeldevanSucursal
 
         private void tarea2(object sender, System.Timers.ElapsedEventArgs e)
         {
-
-            MCopiarYMoverSucursal(this.RutaOrigen, this.RutaDestino, this.RutaDestinoOficinas);
-
+            try
+            {
+                MCopiarYMoverSucursal(this.RutaOrigen, this.RutaDestino, this.RutaDestinoOficinas);
+            }
+            finally
+            {
+                TimerTarea2.Start();
+            }
         }
 
         //Crea El Timer y Lo Inicia 5
@@ -512,9 +520,14 @@ namespace DT_WeldevanSucursal
         {
             TimerTarea2FTP.Stop();
 
-            FTPMCopiarYMoverSucursal(this.RutaOrigen, this.RutaDestino, this.RutaDestinoOficinas);
-
-            TimerTarea2FTP.Start();
+            try
+            {
+                FTPMCopiarYMoverSucursal(this.RutaOrigen, this.RutaDestino, this.RutaDestinoOficinas);
+            }
+            finally
+            {
+                TimerTarea2FTP.Start();
+            }
         }
 
         //Crea El Timer y Lo Inicia 5
@@ -532,11 +545,10 @@ namespace DT_WeldevanSucursal
 
             try
             {
-                SqlConnection _ConexionSQL4 = MConectarSQL();
-
-                FTPMActualizacionesDesdeOficina(this.RutaActualizacionesOficinas, this.RutaDestinoActualizaciones, _ConexionSQL4);
-
-                _ConexionSQL4.Close();
+                using (SqlConnection _ConexionSQL4 = MConectarSQL())
+                {
+                    FTPMActualizacionesDesdeOficina(this.RutaActualizacionesOficinas, this.RutaDestinoActualizaciones, _ConexionSQL4);
+                }
             }
             catch
             {
@@ -560,11 +572,10 @@ namespace DT_WeldevanSucursal
 
             try
             {
-                SqlConnection _ConexionSQL5 = MConectarSQL();
-               
-                FTPMAct_SoloParaLaTiendaDesdeOficinas(this.RutaActualizacionesASucursaldesdeOficinas, this.RutaDestinoActualizaciones, _ConexionSQL5);
-
-                _ConexionSQL5.Close();
+                using (SqlConnection _ConexionSQL5 = MConectarSQL())
+                {
+                    FTPMAct_SoloParaLaTiendaDesdeOficinas(this.RutaActualizacionesASucursaldesdeOficinas, this.RutaDestinoActualizaciones, _ConexionSQL5);
+                }
             }
             catch
             {
@@ -586,15 +597,9 @@ namespace DT_WeldevanSucursal
         {
             TimerTarea6FTP.Stop();
 
-            FTPMCopiarYMoverSucursal(this.RutaOrigen, this.RutaDestino, this.RutaDestinoOficinas);
-
             try
             {
-                SqlConnection _ConexionSQL6 = MConectarSQL();
-
-                FTPMActualizacionesDesdeOficina(this.RutaActualizacionesOficinas, this.RutaDestinoActualizaciones, _ConexionSQL6);
-
-                _ConexionSQL6.Close();
+                FTPMCopiarYMoverSucursal(this.RutaOrigen, this.RutaDestino, this.RutaDestinoOficinas);
             }
             catch
             {
@@ -602,11 +607,21 @@ namespace DT_WeldevanSucursal
 
             try
             {
-                SqlConnection _ConexionSQL5 = MConectarSQL();
+                using (SqlConnection _ConexionSQL6 = MConectarSQL())
+                {
+                    FTPMActualizacionesDesdeOficina(this.RutaActualizacionesOficinas, this.RutaDestinoActualizaciones, _ConexionSQL6);
+                }
+            }
+            catch
+            {
+            }
 
-                FTPMAct_SoloParaLaTiendaDesdeOficinas(this.RutaActualizacionesASucursaldesdeOficinas, this.RutaDestinoActualizaciones, _ConexionSQL5);
-
-                _ConexionSQL5.Close();
+            try
+            {
+                using (SqlConnection _ConexionSQL5 = MConectarSQL())
+                {
+                    FTPMAct_SoloParaLaTiendaDesdeOficinas(this.RutaActualizacionesASucursaldesdeOficinas, this.RutaDestinoActualizaciones, _ConexionSQL5);
+                }
             }
             catch
             {
@@ -660,11 +675,10 @@ namespace DT_WeldevanSucursal
 
             try
             {
-                SqlConnection _ConexionSQL4 = MConectarSQL();
-
-                FTPNET_MActualizacionesDesdeOficina(this.RutaActualizacionesOficinas, this.RutaDestinoActualizaciones, _ConexionSQL4);
-
-                _ConexionSQL4.Close();
+                using (SqlConnection _ConexionSQL4 = MConectarSQL())
+                {
+                    FTPNET_MActualizacionesDesdeOficina(this.RutaActualizacionesOficinas, this.RutaDestinoActualizaciones, _ConexionSQL4);
+                }
             }
             catch
             {
@@ -691,11 +705,10 @@ namespace DT_WeldevanSucursal
 
             try
             {
-                SqlConnection _ConexionSQL5 = MConectarSQL();
-
-                FTPNET_MAct_SoloParaLaTiendaDesdeOficinas(this.RutaActualizacionesASucursaldesdeOficinas, this.RutaDestinoActualizaciones, _ConexionSQL5);
-
-                _ConexionSQL5.Close();
+                using (SqlConnection _ConexionSQL5 = MConectarSQL())
+                {
+                    FTPNET_MAct_SoloParaLaTiendaDesdeOficinas(this.RutaActualizacionesASucursaldesdeOficinas, this.RutaDestinoActualizaciones, _ConexionSQL5);
+                }
             }
             catch
             {
@@ -721,11 +734,10 @@ namespace DT_WeldevanSucursal
 
             try
             {
-                SqlConnection _ConexionSQL7 = MConectarSQL();
-
-                FTPNET_MAct_SistemaPuntodeVenta(this.RutaActualizanSistemaPuntodeVenta, this.RutaDestinoActualizacionSistemaPV, _ConexionSQL7);
-
-                _ConexionSQL7.Close();
+                using (SqlConnection _ConexionSQL7 = MConectarSQL())
+                {
+                    FTPNET_MAct_SistemaPuntodeVenta(this.RutaActualizanSistemaPuntodeVenta, this.RutaDestinoActualizacionSistemaPV, _ConexionSQL7);
+                }
             }
             catch
             {
@@ -1451,10 +1463,14 @@ namespace DT_WeldevanSucursal
 
         private void tarea3(object sender, System.Timers.ElapsedEventArgs e)
         {
-
-            MCopiarYMoverOficinas(this.RutaOrigen, this.RutaDestino);
-
-
+            try
+            {
+                MCopiarYMoverOficinas(this.RutaOrigen, this.RutaDestino);
+            }
+            finally
+            {
+                TimerTarea3.Start();
+            }
         }
 
 
@@ -1482,11 +1498,10 @@ namespace DT_WeldevanSucursal
 
             try
             {
-                SqlConnection _ConexionSQL4 = MConectarSQL();
-
-                MActualizacionesDesdeOficina(RutaActualizacionesOficinas, this.RutaDestinoActualizaciones, _ConexionSQL4);
-
-                _ConexionSQL4.Close();
+                using (SqlConnection _ConexionSQL4 = MConectarSQL())
+                {
+                    MActualizacionesDesdeOficina(RutaActualizacionesOficinas, this.RutaDestinoActualizaciones, _ConexionSQL4);
+                }
             }
             catch
             {
@@ -1499,11 +1514,10 @@ namespace DT_WeldevanSucursal
         {
             try
             {
-                SqlConnection _ConexionSQL4 = MConectarSQL();
-
-                MActualizacionesDesdeOficina(RutaActualizacionesOficinas, this.RutaDestinoActualizaciones, _ConexionSQL4);
-
-                _ConexionSQL4.Close();
+                using (SqlConnection _ConexionSQL4 = MConectarSQL())
+                {
+                    MActualizacionesDesdeOficina(RutaActualizacionesOficinas, this.RutaDestinoActualizaciones, _ConexionSQL4);
+                }
             }
             catch
             {
@@ -1524,11 +1538,10 @@ namespace DT_WeldevanSucursal
 
             try
             {
-                SqlConnection _ConexionSQL5 = MConectarSQL();
-
-                MAct_SoloParaLaTiendaDesdeOficinas(RutaActualizacionesASucursaldesdeOficinas, this.RutaDestinoActualizaciones, _ConexionSQL5);
-
-                _ConexionSQL5.Close();
+                using (SqlConnection _ConexionSQL5 = MConectarSQL())
+                {
+                    MAct_SoloParaLaTiendaDesdeOficinas(RutaActualizacionesASucursaldesdeOficinas, this.RutaDestinoActualizaciones, _ConexionSQL5);
+                }
             }
             catch
             {
@@ -1542,11 +1555,10 @@ namespace DT_WeldevanSucursal
         {
             try
             {
-                SqlConnection _ConexionSQL5 = MConectarSQL();
-
-                MAct_SoloParaLaTiendaDesdeOficinas(RutaActualizacionesASucursaldesdeOficinas, this.RutaDestinoActualizaciones, _ConexionSQL5);
-
-                _ConexionSQL5.Close();
+                using (SqlConnection _ConexionSQL5 = MConectarSQL())
+                {
+                    MAct_SoloParaLaTiendaDesdeOficinas(RutaActualizacionesASucursaldesdeOficinas, this.RutaDestinoActualizaciones, _ConexionSQL5);
+                }
             }
             catch
             {
@@ -1782,6 +1794,7 @@ namespace DT_WeldevanSucursal
         /// </summary>
         public void MActualizacionesDesdeOficina(string _DirectorioOrigenOficinas, string _SubDirectorioDestinoLocal, SqlConnection _ConexionSQL)
         {
+            try
             {
                 TimerTarea4.Stop();
 
@@ -1866,7 +1879,7 @@ namespace DT_WeldevanSucursal
                         if (selectedrow["Estatus"].ToString().Trim() == "0")
                         {
                             string ArchivoOrigen = selectedrow["Archivo"].ToString().Trim();
-                            string SubDirectorioDestinoLocal = System.IO.Path.Combine(_SubDirectorioDestinoLocal, " ");
+                            string SubDirectorioDestinoLocal = _SubDirectorioDestinoLocal;
                             if (!System.IO.Directory.Exists(SubDirectorioDestinoLocal))
                             {
                                 System.IO.Directory.CreateDirectory(SubDirectorioDestinoLocal);
@@ -1905,6 +1918,9 @@ namespace DT_WeldevanSucursal
                     }
 
                 }
+            }
+            finally
+            {
                 TimerTarea4.Start();
             }
         }
@@ -1912,6 +1928,7 @@ namespace DT_WeldevanSucursal
 
         public void MAct_SoloParaLaTiendaDesdeOficinas(string _DirectorioOrigen_OficinasASucursal, string _SubDirectorioDestinoLocal, SqlConnection _ConexionSQL)
         {
+            try
             {
                 TimerTarea5.Stop();
 
@@ -1996,7 +2013,7 @@ namespace DT_WeldevanSucursal
                         if (selectedrow["Estatus"].ToString().Trim() == "0")
                         {
                             string ArchivoOrigen = selectedrow["Archivo"].ToString().Trim();
-                            string SubDirectorioDestinoLocal = System.IO.Path.Combine(_SubDirectorioDestinoLocal, " ");
+                            string SubDirectorioDestinoLocal = _SubDirectorioDestinoLocal;
                             if (!System.IO.Directory.Exists(SubDirectorioDestinoLocal))
                             {
                                 System.IO.Directory.CreateDirectory(SubDirectorioDestinoLocal);
@@ -2035,6 +2052,9 @@ namespace DT_WeldevanSucursal
                     }
 
                 }
+            }
+            finally
+            {
                 TimerTarea5.Start();
             }
         }
@@ -2223,7 +2243,7 @@ namespace DT_WeldevanSucursal
                     }
                     finally
                     {
-                        fs.Close();
+                        if (fs != null) { fs.Close(); }
                         System.IO.File.Delete(validar);
                     }
                 }
@@ -2486,7 +2506,7 @@ namespace DT_WeldevanSucursal
                             }
                             finally
                             {
-                                fs.Close();
+                                if (fs != null) { fs.Close(); }
                                 System.IO.File.Delete(validar);
                             }
                         }
@@ -2877,6 +2897,7 @@ namespace DT_WeldevanSucursal
                     {
                         Root = DirectorioaValidar.Substring(BuscarA_Pos + 1, DirectorioaValidar.Length - (BuscarA_Pos + 1));
                         BuscarA_PosActual = DirectorioaValidar.Length - 1;
+                        Continuar = 0;
                     }
                     else
                     {
@@ -2969,12 +2990,12 @@ namespace DT_WeldevanSucursal
                             }
                             catch
                             {
-                                fs.Close();
+                                if (fs != null) { fs.Close(); }
                                 return 0;//Posible Error de Permisos en Carpeta
                             }
                             finally
                             {
-                                fs.Close();
+                                if (fs != null) { fs.Close(); }
                                 System.IO.File.Delete(FilesPut);
                             }
 
@@ -3075,6 +3096,7 @@ namespace DT_WeldevanSucursal
                 {
                     Root = DirectorioaValidar.Substring(BuscarA_Pos + 1, DirectorioaValidar.Length - (BuscarA_Pos + 1));
                     BuscarA_PosActual = DirectorioaValidar.Length - 1;
+                    Continuar = 0;
                 }
                 else
                 {
@@ -3177,7 +3199,7 @@ namespace DT_WeldevanSucursal
                         }
                         finally
                         {
-                            fs.Close();
+                            if (fs != null) { fs.Close(); }
                             System.IO.File.Delete(FilesPut);
 
                             if (EncontroCarpeta >= 1)
@@ -3242,6 +3264,7 @@ namespace DT_WeldevanSucursal
                 {
                     Root = DirectorioaValidar.Substring(BuscarA_Pos + 1, DirectorioaValidar.Length - (BuscarA_Pos + 1));
                     BuscarA_PosActual = DirectorioaValidar.Length - 1;
+                    Continuar = 0;
                 }
                 else
                 {
@@ -3344,7 +3367,7 @@ namespace DT_WeldevanSucursal
                         }
                         finally
                         {
-                            fs.Close();
+                            if (fs != null) { fs.Close(); }
                             System.IO.File.Delete(FilesPut);
 
                             if (EncontroCarpeta >= 1)
@@ -3409,6 +3432,7 @@ namespace DT_WeldevanSucursal
                 {
                     Root = DirectorioaValidar.Substring(BuscarA_Pos + 1, DirectorioaValidar.Length - (BuscarA_Pos + 1));
                     BuscarA_PosActual = DirectorioaValidar.Length - 1;
+                    Continuar = 0;
                 }
                 else
                 {
@@ -3511,7 +3535,7 @@ namespace DT_WeldevanSucursal
                         }
                         finally
                         {
-                            fs.Close();
+                            if (fs != null) { fs.Close(); }
                             System.IO.File.Delete(FilesPut);
 
                             if (EncontroCarpeta >= 1)
@@ -4301,10 +4325,11 @@ namespace DT_WeldevanSucursal
                 {
 
                     SqlTransaction sqlTran = _ConexionSQL.BeginTransaction();
+                    System.IO.StreamReader myFile = null;
 
                     try
                     {
-                        System.IO.StreamReader myFile = new System.IO.StreamReader(NombreFichero);
+                        myFile = new System.IO.StreamReader(NombreFichero);
                         string TextLine = "";
                         SqlCommand myCommand = new SqlCommand("", _ConexionSQL);
 
@@ -4329,6 +4354,7 @@ namespace DT_WeldevanSucursal
                     }
                     catch (Exception)
                     {
+                        if (myFile != null) { myFile.Close(); }
                         sqlTran.Rollback();
                         EstatusEjecucion = "0";
                     }
@@ -4387,10 +4413,11 @@ namespace DT_WeldevanSucursal
                 {
 
                     SqlTransaction sqlTran = _ConexionSQL.BeginTransaction();
+                    System.IO.StreamReader myFile = null;
 
                     try
                     {
-                        System.IO.StreamReader myFile = new System.IO.StreamReader(NombreFichero);
+                        myFile = new System.IO.StreamReader(NombreFichero);
                         string TextLine = "";
                         SqlCommand myCommand = new SqlCommand("", _ConexionSQL);
 
@@ -4415,6 +4442,7 @@ namespace DT_WeldevanSucursal
                     }
                     catch (Exception)
                     {
+                        if (myFile != null) { myFile.Close(); }
                         sqlTran.Rollback();
                         EstatusEjecucion = "0";
                     }
@@ -4473,10 +4501,11 @@ namespace DT_WeldevanSucursal
                 {
 
                     SqlTransaction sqlTran = _ConexionSQL.BeginTransaction();
+                    System.IO.StreamReader myFile = null;
 
                     try
                     {
-                        System.IO.StreamReader myFile = new System.IO.StreamReader(NombreFichero);
+                        myFile = new System.IO.StreamReader(NombreFichero);
                         string TextLine = "";
                         SqlCommand myCommand = new SqlCommand("", _ConexionSQL);
 
@@ -4501,6 +4530,7 @@ namespace DT_WeldevanSucursal
                     }
                     catch (Exception)
                     {
+                        if (myFile != null) { myFile.Close(); }
                         sqlTran.Rollback();
                         EstatusEjecucion = "0";
                     }

@@ -1,4 +1,5 @@
 using System.IO;
+using System.Threading.Tasks;
 using Xunit;
 using static CSharpTests.Ayuda;
 
@@ -40,6 +41,12 @@ namespace CSharpTests
             Assert.Equal("select 1", File.ReadAllText(Path.Combine(RaizFTP, remota, "Oficinas", "Entrada", nombre)));
             Assert.Single(Directory.GetFiles(Path.Combine(RaizFTP, remota, "Oficinas", "Entrada")));
             Assert.Equal("select 2", File.ReadAllText(Path.Combine(dt.RutaDestinoActualizaciones, todas.ToUpper())));
+            // A remote path with a leading separator, and no listing since the server is out of reach.
+            DT_WeldevanSucursal.DT_WeldevanSucursal fuera = Servicio(Carpeta());
+            fuera.PtoIpServidorFtp = "127.0.0.1:1";
+            Task<int> valida = Task.Run(() => fuera.FTPValidarDirectorioOficinas("\\" + remota, "ComandosFTP.ini", "\\ListaArchivos.Txt"));
+            Assert.True(valida.Wait(30000));
+            Assert.Equal(0, valida.Result);
         }
 
         // 2FTP sends and files the branch's file without 6FTP, beside 4FTP and 5FTP.
