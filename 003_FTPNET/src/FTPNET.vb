@@ -115,9 +115,9 @@ Public Class FTPNET
 
 
         Catch ex As Exception
-            ' On failure this returns the two columns plus any rows read before the error,
-            ' possibly none.
-            Return Dtftp
+            ' A failed listing goes on to the caller, so it is never taken for an empty or whole
+            ' folder.
+            Throw
 
         End Try
     End Function
