@@ -163,10 +163,10 @@ namespace DT_WeldevanSucursal
                         while (TextLine != null)
                         {
                             TextLine = myFile.ReadLine();
-                            if (TextLine != null && TextLine.ToString().Trim().Length != 0)
+                            if (TextLine != null && TextLine.Trim().Length != 0)
                             {
 
-                                myCommand.CommandText = TextLine.ToString();
+                                myCommand.CommandText = TextLine;
                                 myCommand.Transaction = sqlTran;
                                 myCommand.ExecuteNonQuery();
 
@@ -230,7 +230,7 @@ namespace DT_WeldevanSucursal
                         try
                         {
                             global::DT_WeldevanSucursal.WSConexion.Service1 _WS = new global::DT_WeldevanSucursal.WSConexion.Service1();
-                            string str1 = Convert.ToString(_WS.ConvierteArchivo());
+                            _WS.ConvierteArchivo();
                         }
                         catch(Exception)
                         {
@@ -1572,7 +1572,7 @@ namespace DT_WeldevanSucursal
         {
 
             IPHostEntry ipHostInfo;
-            string Paso1 = "";
+            string IpLocal = "";
 
             // Resolve the DNS name of the local machine.
             ipHostInfo = Dns.GetHostEntry(Dns.GetHostName());
@@ -1583,11 +1583,11 @@ namespace DT_WeldevanSucursal
                 // Only keep IP4 addresses.
                 if (ipAddress.AddressFamily.ToString() == "InterNetwork")
                 {
-                    Paso1 = ipAddress.ToString();
+                    IpLocal = ipAddress.ToString();
                 }
             }
 
-            return Paso1;
+            return IpLocal;
 
         }
 
@@ -2219,9 +2219,9 @@ namespace DT_WeldevanSucursal
                         while (TextLine != null)
                         {
                             TextLine = myFile.ReadLine();
-                            if (TextLine != null && TextLine.ToString().Trim().Length != 0)
+                            if (TextLine != null && TextLine.Trim().Length != 0)
                             {
-                                TextLineB = TextLine.ToString();
+                                TextLineB = TextLine;
                                 if (TextLineB.Contains(".") == true)
                                 {
                                     _DtDatos.Rows.Add(new object[] { TextLineB.ToUpper().Trim(), "0" });
@@ -2484,9 +2484,9 @@ namespace DT_WeldevanSucursal
                                 while (TextLine != null)
                                 {
                                     TextLine = myFile.ReadLine();
-                                    if (TextLine != null && TextLine.ToString().Trim().Length != 0)
+                                    if (TextLine != null && TextLine.Trim().Length != 0)
                                     {
-                                        TextLineB = TextLine.ToString();
+                                        TextLineB = TextLine;
 
                                         if (TextLineB.Contains(".") == true)
                                         {
@@ -2968,9 +2968,9 @@ namespace DT_WeldevanSucursal
                                 while (TextLine != null)
                                 {
                                     TextLine = myFile.ReadLine();
-                                    if (TextLine != null && TextLine.ToString().Trim().Length != 0)
+                                    if (TextLine != null && TextLine.Trim().Length != 0)
                                     {
-                                        TextLineB = TextLine.ToString();
+                                        TextLineB = TextLine;
 
                                         if (TextLineB.Contains(".") == false)
                                         {
@@ -3176,9 +3176,9 @@ namespace DT_WeldevanSucursal
                             while (TextLine != null)
                             {
                                 TextLine = myFile.ReadLine();
-                                if (TextLine != null && TextLine.ToString().Trim().Length != 0)
+                                if (TextLine != null && TextLine.Trim().Length != 0)
                                 {
-                                    TextLineB = TextLine.ToString();
+                                    TextLineB = TextLine;
 
                                     if (TextLineB.Contains(".") == false)//si encuentra punto no es archivo
                                     {
@@ -3344,9 +3344,9 @@ namespace DT_WeldevanSucursal
                             while (TextLine != null)
                             {
                                 TextLine = myFile.ReadLine();
-                                if (TextLine != null && TextLine.ToString().Trim().Length != 0)
+                                if (TextLine != null && TextLine.Trim().Length != 0)
                                 {
-                                    TextLineB = TextLine.ToString();
+                                    TextLineB = TextLine;
 
                                     if (TextLineB.Contains(".") == false)//si encuentra punto no es archivo
                                     {
@@ -3512,9 +3512,9 @@ namespace DT_WeldevanSucursal
                             while (TextLine != null)
                             {
                                 TextLine = myFile.ReadLine();
-                                if (TextLine != null && TextLine.ToString().Trim().Length != 0)
+                                if (TextLine != null && TextLine.Trim().Length != 0)
                                 {
-                                    TextLineB = TextLine.ToString();
+                                    TextLineB = TextLine;
 
                                     if (TextLineB.Contains(".") == false)//si encuentra punto no es archivo
                                     {
@@ -4336,10 +4336,10 @@ namespace DT_WeldevanSucursal
                         while (TextLine != null)
                         {
                             TextLine = myFile.ReadLine();
-                            if (TextLine != null && TextLine.ToString().Trim().Length != 0)
+                            if (TextLine != null && TextLine.Trim().Length != 0)
                             {
 
-                                myCommand.CommandText = TextLine.ToString();
+                                myCommand.CommandText = TextLine;
                                 myCommand.Transaction = sqlTran;
                                 myCommand.ExecuteNonQuery();
 
@@ -4424,10 +4424,10 @@ namespace DT_WeldevanSucursal
                         while (TextLine != null)
                         {
                             TextLine = myFile.ReadLine();
-                            if (TextLine != null && TextLine.ToString().Trim().Length != 0)
+                            if (TextLine != null && TextLine.Trim().Length != 0)
                             {
 
-                                myCommand.CommandText = TextLine.ToString();
+                                myCommand.CommandText = TextLine;
                                 myCommand.Transaction = sqlTran;
                                 myCommand.ExecuteNonQuery();
 
@@ -4512,10 +4512,10 @@ namespace DT_WeldevanSucursal
                         while (TextLine != null)
                         {
                             TextLine = myFile.ReadLine();
-                            if (TextLine != null && TextLine.ToString().Trim().Length != 0)
+                            if (TextLine != null && TextLine.Trim().Length != 0)
                             {
 
-                                myCommand.CommandText = TextLine.ToString();
+                                myCommand.CommandText = TextLine;
                                 myCommand.Transaction = sqlTran;
                                 myCommand.ExecuteNonQuery();
 
