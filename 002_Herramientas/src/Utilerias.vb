@@ -30,7 +30,7 @@ Public Class Utilerias
             intMatriz = dblCifra * intMultiplicador
             intMultiplicador = If(intMultiplicador = 1, 2, 1)
             If intMatriz > 9 Then
-                intMatriz = CType(Convert.ToInt16(intMatriz.ToString.Trim.Substring(0, 1)) + Convert.ToInt16(intMatriz.ToString.Trim.Substring(1, 1)), Int16)
+                intMatriz = Convert.ToInt16(intMatriz.ToString.Trim.Substring(0, 1)) + Convert.ToInt16(intMatriz.ToString.Trim.Substring(1, 1))
             End If
             dblSumaP += intMatriz
         Next
