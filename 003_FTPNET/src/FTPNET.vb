@@ -88,38 +88,31 @@ Public Class FTPNET
 
 
     ''obtenemos los archivos del ftp si existen
+    ' A failed listing is not caught: it goes on to the caller, so it is never taken for an empty
+    ' or whole folder.
     Public Function ObtieneArchivosCarpetasFTP(ByVal dir As String, ByVal user As String, ByVal pass As String) As DataTable
         Dim validaarch As String = ""
         Dim ValidaExiste As String = "0"
         Dim Dtftp As New DataTable
         Dtftp.Columns.Add("Archivo", GetType(String))
         Dtftp.Columns.Add("Estatus", GetType(String))
-        Try
-            Dim ftp As FtpWebRequest = DirectCast(WebRequest.Create(dir), FtpWebRequest)
-            Dim networkCredential As NetworkCredential = New NetworkCredential(user, pass)
-            ftp.Credentials = networkCredential
-            ftp.Method = "NLST"
-            Dim sr As New StreamReader(ftp.GetResponse.GetResponseStream())
+        Dim ftp As FtpWebRequest = DirectCast(WebRequest.Create(dir), FtpWebRequest)
+        Dim networkCredential As NetworkCredential = New NetworkCredential(user, pass)
+        ftp.Credentials = networkCredential
+        ftp.Method = "NLST"
+        Dim sr As New StreamReader(ftp.GetResponse.GetResponseStream())
+        validaarch = sr.ReadLine()
+
+        Do Until (validaarch Is Nothing)
+
+            ' The integer 0 is stored as the string "0" in the Estatus column.
+            Dtftp.Rows.Add(validaarch.Trim(), 0)
             validaarch = sr.ReadLine()
 
-            Do Until (validaarch Is Nothing)
+        Loop
+        sr.Close()
 
-                ' The integer 0 is stored as the string "0" in the Estatus column.
-                Dtftp.Rows.Add(validaarch.Trim(), 0)
-                validaarch = sr.ReadLine()
-
-            Loop
-            sr.Close()
-
-            Return Dtftp
-
-
-        Catch ex As Exception
-            ' A failed listing goes on to the caller, so it is never taken for an empty or whole
-            ' folder.
-            Throw
-
-        End Try
+        Return Dtftp
     End Function
 
     Public Function CopiaOficinasAtienda(ByVal Url As String, ByVal Path_Destino As String) As Boolean
